@@ -1,0 +1,3 @@
+Public Class TopheaderTheam
+
+End Class
