@@ -14,53 +14,7 @@ Public Class FrmConformForNewVersion
 
     Private Sub btnDiscard_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnDiscard.Click
         On Error Resume Next
-        Dim result As Integer
-        Dim pah As String
-        Control.CheckForIllegalCrossThreadCalls = False
-        Dim fileSystemObj = CreateObject("Scripting.FileSystemObject")
-        If (Not fileSystemObj.FolderExists(My.Application.Info.DirectoryPath & "\" & downloadFolderName)) Then
-            fileSystemObj.CreateFolder(My.Application.Info.DirectoryPath & "\" & downloadFolderName)
-        End If
-        Dim output = fileSystemObj.CreateTextFile(My.Application.Info.DirectoryPath & "\" & downloadFolderName & "\aucheckstate.dat", True)
-        output.WriteLine("STOP")
-        output.Close()
-        Dim sc As New ServiceController("WinServiceAUNet4")
-        If sc.Status = ServiceControllerStatus.Running OrElse sc.Status = ServiceControllerStatus.StartPending Then
-            sc.Stop()
-        End If
-        If fileSystemObj.FileExists(My.Application.Info.DirectoryPath & "\UnInstallService.bat") Then
-            pah = My.Application.Info.DirectoryPath & "\UnInstallService.bat"
-            result = Shell(pah, 0, False) 'running the batch file
-        Else
-            output = fileSystemObj.CreateTextFile(My.Application.Info.DirectoryPath & "\UnInstallService.bat", True)
-            output.WriteLine("set installutil=""C:\Windows\Microsoft.NET\Framework\v4.0.30319\installutil.exe""")
-            output.WriteLine("set service=WinServiceAUNet4.exe")
-            output.WriteLine("%installutil% -u %~dp0\%service%")
-            output.WriteLine("pause")
-            output.Close()
-            pah = My.Application.Info.DirectoryPath & "\UnInstallService.bat"
-            result = Shell(pah, 0, False) 'running the batch file
-        End If
-        If fileSystemObj.FileExists(My.Application.Info.DirectoryPath & "\InstallService.bat") Then
-            pah = My.Application.Info.DirectoryPath & "\InstallService.bat"
-            result = Shell(pah, 0, False) 'running the batch file
-            output = fileSystemObj.CreateTextFile(My.Application.Info.DirectoryPath & "\" & downloadFolderName & "\aucheckstate.dat", True)
-            output.WriteLine("START")
-            output.Close()
-        Else
-            output = fileSystemObj.CreateTextFile(My.Application.Info.DirectoryPath & "\InstallService.bat", True)
-            output.WriteLine("set installutil=""C:\Windows\Microsoft.NET\Framework\v4.0.30319\installutil.exe""")
-            output.WriteLine("set service=WinServiceAUNet4.exe")
-            output.WriteLine("%installutil% %~dp0\%service%")
-            output.WriteLine("pause")
-            output.Close()
-            pah = My.Application.Info.DirectoryPath & "\InstallService.bat"
-            result = Shell(pah, 0, False) 'running the batch file
-            output = fileSystemObj.CreateTextFile(My.Application.Info.DirectoryPath & "\" & downloadFolderName & "\aucheckstate.dat", True)
-            output.WriteLine("START")
-            output.Close()
-        End If
-        fileSystemObj = Nothing
+        btnDiscardClick()
         Me.Close()
         Application.Exit()
         End
@@ -396,7 +350,7 @@ ErrHandler:
         Return If(String.IsNullOrWhiteSpace(newversion), "0.0.0.0", newversion)
     End Function
 
-    Private Function GetPackageVersionFromManifest(ByVal manifestPath As String) As String
+    Friend Shared Function GetPackageVersionFromManifest(ByVal manifestPath As String) As String
         Try
             If String.IsNullOrWhiteSpace(manifestPath) OrElse Not File.Exists(manifestPath) Then
                 Return "0.0.0.0"
@@ -417,7 +371,7 @@ ErrHandler:
         Return "0.0.0.0"
     End Function
 
-    Private Function GetProductPackageName() As String
+    Friend Shared Function GetProductPackageName() As String
         Try
             Select Case CInt(ProdId)
                 Case 2

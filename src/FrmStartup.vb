@@ -116,6 +116,21 @@ Partial Class FrmStartup
             btnNext.Enabled = True
         End Try
     End Sub
+    Private Function IsDotNetVersionInstalled(ver As String) As Boolean
+        Return New helper_Dotnet().IsDotNet472Installed()
+    End Function
+    ''' <summary>
+    ''' Downloads the .NET Framework installer from the selected product's base URL beside the
+    ''' program, then installs it silently. True when the framework is present afterwards.
+    ''' </summary>
+    Private Function TryInstallRequirementsOnline() As Boolean
+        Dim installerName As String = "NDP472-KB4054530-x86-x64-AllOS-ENU.exe"
+        Dim installerPath As String = Path.Combine(Application.StartupPath, installerName)
+        Using cli As New WebClientEx() With {.RequestTimeout = 600000}
+            cli.DownloadFile(GetBaseUrlForProduct(TryCast(ComboBoxSoftwareSelection.SelectedItem, String)) & installerName, installerPath)
+        End Using
+        Return New helper_Dotnet().TryInstallDotNet472Silently(installerPath)
+    End Function
     Private Sub CheckRecommendedFileSilently(installPath As String)
         Try
             Dim fp = Path.Combine(installPath, "RecommendedFile.dat")
@@ -359,15 +374,4 @@ Partial Class FrmStartup
             MessageBox.Show("Failed to process updater.xml: " & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
-#Region "Password validation helper"
-    ''' <summary>
-    ''' An empty return means the password was rejected. Any other value sets Bypass.
-    ''' </summary>
-    Private Function GetServerUrlIfPasswordValid(pwd As String) As String
-        If pwd = "admin" Then
-            Return "http://telsavia.example/"
-        End If
-        Return String.Empty
-    End Function
-#End Region
 End Class

@@ -74,6 +74,15 @@ Partial Public Class FrmUpdationStart
     Private Shared Function ShowWindow(ByVal hWnd As IntPtr, ByVal nCmdShow As Integer) As Boolean
     End Function
 
+    <DllImport("user32.dll", SetLastError:=True)> _
+    Private Shared Sub SwitchToThisWindow(ByVal hWnd As IntPtr, ByVal fAltTab As Boolean)
+    End Sub
+
+    ''' <summary>
+    ''' jkHandleDowork invokes itself through this delegate to get back onto the UI thread.
+    ''' </summary>
+    Public Delegate Sub jkoperationjk(ByVal sender As Object)
+
     ''' <summary>
     ''' ArrayList holds items as Object, so each entry must be cast when it is read.
     ''' </summary>

@@ -1,8 +1,23 @@
 Imports System.IO
 Imports System.Security.Principal
+Imports System.ServiceProcess
 
 Module ModComman
     Public FrmWait As JK_FrmWaitForConfirmation
+    Public downloadFolderName As String = "AUPatch"
+    Public SourcePath As String = "http://telsavia.example/fl/dfile/"
+    Public SourceFile As String = SourcePath & "updater.xml"
+    Public ProdId As Integer = 1
+    Public newversion As String = ""
+    Public RegistrationNo As String = "License not available"
+    Public emailmsg As New System.Text.StringBuilder()
+    Public Logfilename As String = "AutoU.log"
+    Public ConfirmationCaption As String = "New version is available for your software" & vbCrLf & "and is ready to install."
+    Public IncludeAdvancePackages As Boolean = False
+    Public _worker As System.Threading.Thread
+    Public _stopRequested As Boolean = False
+    Public arrValues() As String
+    Public downloadMissingOnly As Boolean = True
     Declare Function LoadLibrary Lib "kernel32" Alias "LoadLibraryA" (ByVal lpLibFileName As String) As Long
     Declare Function FreeLibrary Lib "kernel32" (ByVal hLibModule As Long) As Long
     Public Function getCopyTime(Optional ByVal totalsizeInByte As Long = 0) As String
@@ -134,4 +149,134 @@ Module ModComman
         Application.Run(New FrmUpdationStart)
         Application.DoEvents()
     End Sub
+    Sub CloseWaitForm()
+        On Error Resume Next
+        If FrmWait IsNot Nothing AndAlso FrmWait.IsHandleCreated Then
+            FrmWait.Invoke(New MethodInvoker(AddressOf FrmWait.Close))
+        End If
+    End Sub
+    Sub Main()
+        InitGlobalErrorHandler()
+        Dim startup As New FrmStartup()
+        Application.Run(startup)
+        If startup.Result Is Nothing OrElse Not startup.Result.nextStep Then Return
+        ProdId = startup.Result.ProductId
+        CheckUpdate(SourcePath, "")
+        Application.Run(FrmConformForNewVersion)
+    End Sub
+    ''' <summary>
+    ''' Fetches the server's updater.xml into the download folder and compares it with the local
+    ''' one. True when the server has a package that is newer or missing locally. The second
+    ''' argument is always passed empty and is not read.
+    ''' </summary>
+    Public Function CheckUpdate(ByVal serverPath As String, ByVal unusedArgument As String) As Boolean
+        Dim serverManifest As String = Path.Combine(My.Application.Info.DirectoryPath, downloadFolderName, "updater.xml")
+        Try
+            Directory.CreateDirectory(Path.GetDirectoryName(serverManifest))
+            Using client As New SafeWebClient()
+                client.DownloadFile(serverPath & "updater.xml", serverManifest)
+            End Using
+        Catch ex As Exception
+            JK_LogWritterText(ex, "ModComman_CheckUpdate")
+            ConfirmationCaption = "The update server could not be reached." & vbCrLf & "Please try again later."
+            Return False
+        End Try
+        newversion = FrmConformForNewVersion.GetPackageVersionFromManifest(serverManifest)
+        Dim compare As UpdateManifestCompareResult = UpdateManifestComparer.CompareFiles(serverManifest, Path.Combine(My.Application.Info.DirectoryPath, "updater.xml"), My.Application.Info.DirectoryPath)
+        If compare.IsValid AndAlso compare.ChangedFiles.Count > 0 Then
+            ConfirmationCaption = "New version is available for your software" & vbCrLf & "and is ready to install."
+            Return True
+        End If
+        ConfirmationCaption = "Your software is up-to-date" & vbCrLf & "no need to update"
+        Return False
+    End Function
+    ''' <summary>
+    ''' Each server gets its own download folder, e.g. AUPatch_telsavia_example for
+    ''' http://telsavia.example/, so the files and checkpoints of two servers never mix.
+    ''' </summary>
+    Public Function GetDownloadFolderNameForSource(ByVal serverUrl As String) As String
+        Dim serverUri As New Uri(serverUrl)
+        Return "AUPatch_" & String.Concat((serverUri.Host & serverUri.AbsolutePath).Select(Function(c) If(Char.IsLetterOrDigit(c), c, "_"c))).Trim("_"c)
+    End Function
+    ''' <summary>
+    ''' The resume checkpoint is &lt;program folder&gt;\&lt;downloadFolderName&gt;\&lt;fileName&gt;.dat, one value a
+    ''' line. Saving appends the value and reads the file back, so values(0) is always the first
+    ''' value ever saved.
+    ''' </summary>
+    Sub JK_LoadValues(ByRef values() As String, ByVal fileName As String)
+        Dim datFile As String = Path.Combine(My.Application.Info.DirectoryPath, downloadFolderName, fileName & ".dat")
+        If File.Exists(datFile) Then values = File.ReadAllLines(datFile)
+    End Sub
+    Sub JK_saveValues(ByRef values() As String, ByVal value As String, ByVal fileName As String)
+        File.AppendAllText(Path.Combine(My.Application.Info.DirectoryPath, downloadFolderName, fileName & ".dat"), value & Environment.NewLine)
+        JK_LoadValues(values, fileName)
+    End Sub
+    Function JK_CheckValues(ByVal values() As String, ByVal value As String) As Boolean
+        Return values IsNot Nothing AndAlso values.Contains(value)
+    End Function
+    ''' <summary>
+    ''' Resets the auto-update service: aucheckstate.dat STOP, service stopped, uninstalled and
+    ''' installed again through the batch files, then START.
+    ''' </summary>
+    Sub btnDiscardClick()
+        On Error Resume Next
+        Dim result As Integer
+        Dim pah As String
+        Control.CheckForIllegalCrossThreadCalls = False
+        Dim fileSystemObj = CreateObject("Scripting.FileSystemObject")
+        If (Not fileSystemObj.FolderExists(My.Application.Info.DirectoryPath & "\" & downloadFolderName)) Then
+            fileSystemObj.CreateFolder(My.Application.Info.DirectoryPath & "\" & downloadFolderName)
+        End If
+        Dim output = fileSystemObj.CreateTextFile(My.Application.Info.DirectoryPath & "\" & downloadFolderName & "\aucheckstate.dat", True)
+        output.WriteLine("STOP")
+        output.Close()
+        Dim sc As New ServiceController("WinServiceAUNet4")
+        If sc.Status = ServiceControllerStatus.Running OrElse sc.Status = ServiceControllerStatus.StartPending Then
+            sc.Stop()
+        End If
+        If fileSystemObj.FileExists(My.Application.Info.DirectoryPath & "\UnInstallService.bat") Then
+            pah = My.Application.Info.DirectoryPath & "\UnInstallService.bat"
+            result = Shell(pah, 0, False) 'running the batch file
+        Else
+            output = fileSystemObj.CreateTextFile(My.Application.Info.DirectoryPath & "\UnInstallService.bat", True)
+            output.WriteLine("set installutil=""C:\Windows\Microsoft.NET\Framework\v4.0.30319\installutil.exe""")
+            output.WriteLine("set service=WinServiceAUNet4.exe")
+            output.WriteLine("%installutil% -u %~dp0\%service%")
+            output.WriteLine("pause")
+            output.Close()
+            pah = My.Application.Info.DirectoryPath & "\UnInstallService.bat"
+            result = Shell(pah, 0, False) 'running the batch file
+        End If
+        If fileSystemObj.FileExists(My.Application.Info.DirectoryPath & "\InstallService.bat") Then
+            pah = My.Application.Info.DirectoryPath & "\InstallService.bat"
+            result = Shell(pah, 0, False) 'running the batch file
+            output = fileSystemObj.CreateTextFile(My.Application.Info.DirectoryPath & "\" & downloadFolderName & "\aucheckstate.dat", True)
+            output.WriteLine("START")
+            output.Close()
+        Else
+            output = fileSystemObj.CreateTextFile(My.Application.Info.DirectoryPath & "\InstallService.bat", True)
+            output.WriteLine("set installutil=""C:\Windows\Microsoft.NET\Framework\v4.0.30319\installutil.exe""")
+            output.WriteLine("set service=WinServiceAUNet4.exe")
+            output.WriteLine("%installutil% %~dp0\%service%")
+            output.WriteLine("pause")
+            output.Close()
+            pah = My.Application.Info.DirectoryPath & "\InstallService.bat"
+            result = Shell(pah, 0, False) 'running the batch file
+            output = fileSystemObj.CreateTextFile(My.Application.Info.DirectoryPath & "\" & downloadFolderName & "\aucheckstate.dat", True)
+            output.WriteLine("START")
+            output.Close()
+        End If
+        fileSystemObj = Nothing
+    End Sub
+#Region "Password validation helper"
+    ''' <summary>
+    ''' An empty return means the password was rejected. Any other value sets Bypass.
+    ''' </summary>
+    Public Function GetServerUrlIfPasswordValid(pwd As String) As String
+        If pwd = "admin" Then
+            Return "http://telsavia.example/"
+        End If
+        Return String.Empty
+    End Function
+#End Region
 End Module

@@ -73,7 +73,7 @@ Public Class Repair
     End Sub
 
     ' HTTP HEAD based existence check
-    Private Function UrlFileExists(url As String) As Boolean
+    Friend Shared Function UrlFileExists(url As String) As Boolean
         Try
             Dim req As HttpWebRequest = SafeHttpRequestFactory.Create(url)
             req.Method = "HEAD"   ' fast check, no body

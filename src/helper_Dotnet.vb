@@ -60,7 +60,7 @@ Public Class helper_Dotnet
         Next
     End Sub
 
-    Private Function IsDotNet472Installed() As Boolean
+    Friend Function IsDotNet472Installed() As Boolean
         Try
             Using key = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full", False)
                 If key Is Nothing Then Return False
@@ -77,7 +77,7 @@ Public Class helper_Dotnet
         End Try
     End Function
 
-    Private Function TryInstallDotNet472Silently(installerPath As String, Optional timeoutMs As Integer = 600000) As Boolean
+    Friend Function TryInstallDotNet472Silently(installerPath As String, Optional timeoutMs As Integer = 600000) As Boolean
         Try
             Dim psi As New ProcessStartInfo With {
                 .FileName = installerPath,
