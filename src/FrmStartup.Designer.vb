@@ -20,6 +20,7 @@ Partial Class FrmStartup
         Me.DataGridViewRequrments = New System.Windows.Forms.DataGridView()
         Me.Label1 = New System.Windows.Forms.Label()
         Me.btnRepair = New System.Windows.Forms.Button()
+        Me.btnChangePath = New System.Windows.Forms.Button()
         CType(Me.DataGridViewRequrments, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
@@ -65,6 +66,15 @@ Partial Class FrmStartup
         Me.TextBoxFilePath.Name = "TextBoxFilePath"
         Me.TextBoxFilePath.Size = New System.Drawing.Size(258, 20)
         Me.TextBoxFilePath.TabIndex = 15
+        '
+        'btnChangePath
+        '
+        Me.btnChangePath.Location = New System.Drawing.Point(542, 83)
+        Me.btnChangePath.Name = "btnChangePath"
+        Me.btnChangePath.Size = New System.Drawing.Size(75, 23)
+        Me.btnChangePath.TabIndex = 17
+        Me.btnChangePath.Text = "Change"
+        Me.btnChangePath.UseVisualStyleBackColor = True
         '
         'ComboBoxSoftwareSelection
         '
@@ -121,6 +131,7 @@ Partial Class FrmStartup
         Me.Controls.Add(Me.btnNext)
         Me.Controls.Add(Me.txtPasswordBypass)
         Me.Controls.Add(Me.lblPrompt)
+        Me.Controls.Add(Me.btnChangePath)
         Me.Controls.Add(Me.TextBoxFilePath)
         Me.Controls.Add(Me.ComboBoxSoftwareSelection)
         Me.Controls.Add(Me.Label2)

@@ -208,12 +208,12 @@ Partial Public Class FrmUpdationStart
     End Function
 
 
-    Private Sub btnDiscard_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub btnDiscard_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDiscard.MouseEnter
         On Error Resume Next
         btnDiscard.Image = My.Resources.cancel_h
     End Sub
 
-    Private Sub btnDiscard_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub btnDiscard_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDiscard.MouseLeave
         On Error Resume Next
         btnDiscard.Image = My.Resources.cancel
     End Sub

@@ -155,8 +155,36 @@ Module ModComman
             FrmWait.Invoke(New MethodInvoker(AddressOf FrmWait.Close))
         End If
     End Sub
+    ''' <summary>
+    ''' After a restart that replaced locked files: when every pending package verifies against the
+    ''' program folder, pending-updater.xml becomes the local updater.xml and both pending files
+    ''' are removed. Otherwise they stay, and each failure is logged.
+    ''' </summary>
+    Sub ValidatePendingPackagesAfterRestart()
+        Dim programFolder As String = My.Application.Info.DirectoryPath
+        Dim pendingState As String = Path.Combine(programFolder, "pending-package-state.xml")
+        Dim pendingUpdaterXml As String = Path.Combine(programFolder, "pending-updater.xml")
+        If Not File.Exists(pendingState) Then Return
+        Try
+            Dim allVerified As Boolean = True
+            For Each pendingPackage In PendingPackageStateStore.Load(pendingState)
+                Dim verification As PackageValidationResult = PackageInstallVerifier.ValidatePackage(pendingPackage, programFolder)
+                If Not verification.Succeeded Then
+                    allVerified = False
+                    TraceLog.Write("RestartValidation.Failed", pendingPackage.PackageName & " | " & verification.FailureMessage)
+                End If
+            Next
+            If Not allVerified Then Return
+            PackageManifestPromoter.WriteServerManifest(pendingUpdaterXml, Path.Combine(programFolder, "updater.xml"))
+            File.Delete(pendingUpdaterXml)
+            File.Delete(pendingState)
+        Catch ex As Exception
+            TraceLog.WriteException("RestartValidation.Failed", ex)
+        End Try
+    End Sub
     Sub Main()
         InitGlobalErrorHandler()
+        ValidatePendingPackagesAfterRestart()
         Dim startup As New FrmStartup()
         Application.Run(startup)
         If startup.Result Is Nothing OrElse Not startup.Result.nextStep Then Return
