@@ -214,8 +214,9 @@ Partial Public Class FrmUpdationStart
             AddHandler client2.DownloadProgressChanged, AddressOf DownloadProgressCallback
 
             ' The lambda adapts the two-argument DownloadFileCompleted event to the three-argument
-            ' callback, always passing False.
-            AddHandler client2.DownloadFileCompleted, Sub(a, k) DownloadFileCallBack2(a, k, False)
+            ' callback, always passing False, and runs it on this form's thread (Mono raises the
+            ' event on the first UI thread).
+            AddHandler client2.DownloadFileCompleted, Sub(a, k) Me.BeginInvoke(New MethodInvoker(Sub() DownloadFileCallBack2(a, k, False)))
             stw = New Stopwatch()
 
             stw.Start()

@@ -324,11 +324,11 @@ Partial Public Class FrmUpdationStart
                         installAllFile.Add(My.Application.Info.DirectoryPath + "\" + downloadFolderName + "\" + elementName)
                         Application.DoEvents()
                     Next
-                    ' No package is queued and no pmsdninfo.dat is waiting, so there is nothing to
-                    ' install. The code reports the version, removes the dat file, stops the
-                    ' service, closes and ends the process.
+                    ' No package is queued and pmsdninfo.dat holds no install of an earlier run
+                    ' waiting after its backup, so there is nothing to install. The code reports the
+                    ' version, removes the dat file, stops the service, closes and ends the process.
                     If filesNames.Count = 0 Then
-                        If File.Exists(My.Application.Info.DirectoryPath + "\" + downloadFolderName + "\" + "pmsdninfo.dat") = False Then
+                        If JK_CheckValues(arrValues, "PmsBackupCompleted") = False Then
                             Dim xmlFileDownloaded As XDocument = UpdaterXmlLoader.Load(My.Application.Info.DirectoryPath + "\" + downloadFolderName + "\" + "updater.xml")
                             Dim versionAvailable As IEnumerable(Of XElement) = xmlFileDownloaded.Descendants().Select(Function(updater) updater)
                             ' The default package element is read first. ProdId 2 and 3 replace it

@@ -57,22 +57,27 @@ Partial Public Class FrmUpdationStart
         lbxStatus.Text = "Downloading " & fileName & "..."
         AddHandler client.DownloadProgressChanged, AddressOf DownloadProgress
         AddHandler client.DownloadFileCompleted,
-            Sub(sender As Object, e As AsyncCompletedEventArgs)
-                _activeDownloadClient = Nothing
-                If _stopRequested OrElse e.Cancelled Then
-                    FinishCanceledUpdate()
-                    Return
-                End If
-                If e.Error IsNot Nothing Then
-                    SafeLog(e.Error, "FrmUpdationStart_DownloadNextPackage_" & fileName)
-                    installAllFile.Remove(DownloadedPackagePath(fileName))
-                    Try : File.Delete(DownloadedPackagePath(fileName)) : Catch : End Try
-                Else
-                    File.AppendAllText(Logfilename, vbCrLf & "Downloaded package: " & fileName)
-                End If
-                DownloadNextPackage(downloadFiles, index + 1)
-            End Sub
+            Sub(sender As Object, e As AsyncCompletedEventArgs) Me.BeginInvoke(New MethodInvoker(Sub() PackageDownloaded(downloadFiles, index, fileName, e)))
         client.DownloadFileAsync(New Uri(SourcePath & fileName), DownloadedPackagePath(fileName))
+    End Sub
+
+    ''' <summary>
+    ''' Runs on this form's thread (Mono raises the completion on the first UI thread).
+    ''' </summary>
+    Private Sub PackageDownloaded(ByVal downloadFiles As ArrayList, ByVal index As Integer, ByVal fileName As String, ByVal e As AsyncCompletedEventArgs)
+        _activeDownloadClient = Nothing
+        If _stopRequested OrElse e.Cancelled Then
+            FinishCanceledUpdate()
+            Return
+        End If
+        If e.Error IsNot Nothing Then
+            SafeLog(e.Error, "FrmUpdationStart_PackageDownloaded_" & fileName)
+            installAllFile.Remove(DownloadedPackagePath(fileName))
+            Try : File.Delete(DownloadedPackagePath(fileName)) : Catch : End Try
+        Else
+            File.AppendAllText(Logfilename, vbCrLf & "Downloaded package: " & fileName)
+        End If
+        DownloadNextPackage(downloadFiles, index + 1)
     End Sub
 
     Private Function VerifyUpdateFileAvailable(ByVal url As String) As Boolean
