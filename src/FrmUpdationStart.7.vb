@@ -55,14 +55,15 @@ Partial Public Class FrmUpdationStart
         Dim client As New WebClient()
         _activeDownloadClient = client
         lbxStatus.Text = "Downloading " & fileName & "..."
-        AddHandler client.DownloadProgressChanged, AddressOf DownloadProgress
+        AddHandler client.DownloadProgressChanged, Sub(sender As Object, e As DownloadProgressChangedEventArgs) Me.BeginInvoke(New DownloadProgressChangedEventHandler(AddressOf DownloadProgress), sender, e)
         AddHandler client.DownloadFileCompleted,
             Sub(sender As Object, e As AsyncCompletedEventArgs) Me.BeginInvoke(New MethodInvoker(Sub() PackageDownloaded(downloadFiles, index, fileName, e)))
         client.DownloadFileAsync(New Uri(SourcePath & fileName), DownloadedPackagePath(fileName))
     End Sub
 
     ''' <summary>
-    ''' Runs on this form's thread (Mono raises the completion on the first UI thread).
+    ''' Runs on this form's thread, as the progress does: Mono raises WebClient's events on the
+    ''' first UI thread.
     ''' </summary>
     Private Sub PackageDownloaded(ByVal downloadFiles As ArrayList, ByVal index As Integer, ByVal fileName As String, ByVal e As AsyncCompletedEventArgs)
         _activeDownloadClient = Nothing
