@@ -148,6 +148,9 @@ Module ModComman
         On Error Resume Next
         Application.Run(New FrmUpdationStart)
         Application.DoEvents()
+        ' Every way out of the update window ends the program. Application.Exit on this thread
+        ' doesn't end the confirmation window's loop under Mono, so the program ends here.
+        End
     End Sub
     Sub CloseWaitForm()
         On Error Resume Next
