@@ -430,10 +430,6 @@ Partial Public Class FrmUpdationStart
                     lbxStatus.Text = "Downloading update..."
                     Application.DoEvents()
                     Me.Update()
-                    ' Captured here, on the UI thread, so the worker can post back to it through
-                    ' jkHandleDowork.
-                    _syncContextz = SynchronizationContext.Current
-
                     jkDownloadFile = filesNames
                     _packageDownloadStopwatch.Restart()
                     ' The worker only marshals work back to the UI thread; the download itself
@@ -512,8 +508,8 @@ Partial Public Class FrmUpdationStart
 
     ''' <summary>
     ''' sender is this form, passed by _worker.Start(Me). On the worker thread InvokeRequired is
-    ''' true and the call is marshalled back. Either way downloadfilesjk is posted to the UI
-    ''' context, so the download itself starts on the UI thread.
+    ''' true and the call is marshalled back. Either way downloadfilesjk is posted to this window's
+    ''' own thread, so the download and what follows it run there.
     ''' </summary>
     Public Sub jkHandleDowork(ByVal sender As Object)
         Control.CheckForIllegalCrossThreadCalls = False
@@ -524,7 +520,7 @@ Partial Public Class FrmUpdationStart
 
 
                 Try
-                    _syncContextz.Post(Sub() downloadfilesjk(jkBackupFile, jkDownloadFile, True, False), Nothing)
+                    Me.BeginInvoke(New MethodInvoker(Sub() downloadfilesjk(jkBackupFile, jkDownloadFile, True, False)))
                 Catch ex As Exception
                     JK_LogWritterText(ex, "FrmUpdationStart_jkHandleDowork")
                     IO.File.AppendAllText(Logfilename, vbCrLf)

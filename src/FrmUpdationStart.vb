@@ -112,7 +112,6 @@ Partial Public Class FrmUpdationStart
     Private ElapsedMillisecondsjk As Double
     Private _activeDownloadClient As System.Net.WebClient
     Private _cancelInProgress As Boolean = False
-    Private _syncContextz As System.Threading.SynchronizationContext
     Private _advancePackagesSkipped As Boolean = False
     ''' <summary>
     ''' Window class style that asks Windows to draw a drop shadow. It only takes effect when it is
