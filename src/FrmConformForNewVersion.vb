@@ -70,12 +70,18 @@ ErrHandler:
             Dim adminPwd As String = InputBox(alertMessage & vbCrLf & "Please enter the administrator password to continue:", "Administrator Password").Trim()
             If String.IsNullOrEmpty(adminPwd) Then
                 MessageBox.Show("No password entered. Operation cancelled.", "Access Denied", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                TopMost = originalTopMost
                 Exit Sub
             End If
             TopMost = originalTopMost
 
             Dim pmsws As New com.telsavia.pmsWebService()
-            Dim credentials As String() = pmsws.AutoUpdaterCredentialjk()
+            Dim credentials As String() = Nothing
+            Try
+                credentials = pmsws.AutoUpdaterCredentialjk()
+            Catch ex As Exception
+                JK_LogWritterText(ex, "FrmConformForNewVersion_btnAllow_Click")
+            End Try
 
             If credentials Is Nothing OrElse credentials.Length = 0 Then
                 MessageBox.Show("Unable to retrieve credentials. Please contact your administrator.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -286,10 +292,18 @@ ErrHandler:
 
         Dim fileDownloadStatus As Boolean
         Dim updateSummary As UpdateAvailabilitySummary
-        Using downloader As New WebClient()
-            Dim savePath As String = Path.Combine(My.Application.Info.DirectoryPath, downloadFolderName, "updater.xml")
-            downloader.DownloadFile(SourceFile, savePath)
-        End Using
+        Try
+            Using downloader As New WebClient()
+                Dim savePath As String = Path.Combine(My.Application.Info.DirectoryPath, downloadFolderName, "updater.xml")
+                downloader.DownloadFile(SourceFile, savePath)
+            End Using
+        Catch ex As Exception
+            JK_LogWritterText(ex, "FrmConformForNewVersion_txtpwd_KeyDown")
+            Label2.Text = "The update server could not be reached." & vbCrLf & "Please try again later."
+            CloseWaitForm()
+            ResetPasswordUI()
+            Exit Sub
+        End Try
 
         fileDownloadStatus = CheckUpdate(SourcePath, "")
         updateSummary = ShowUpdateSummary(serverName)

@@ -186,7 +186,6 @@ Partial Class FrmStartup
     ''' </summary>
     Private Sub BtnNext_Click(sender As Object, e As EventArgs) Handles btnNext.Click
         SetStatus("Ready. You can proceed when you're ready.")
-        Result.Bypass = False
         Result.ProductId = 1
         Result.nextStep = True
         Me.Close()
@@ -366,7 +365,7 @@ Partial Class FrmStartup
                 btnNext.Enabled = True
                 SetStatus("All required files are present for the selected folder.")
             Else
-                btnNext.Enabled = True
+                btnNext.Enabled = False
                 SetStatus($"Missing files in this folder: {missing.Count}.")
             End If
         Catch ex As Exception

@@ -449,15 +449,21 @@ Partial Public Class FrmUpdationStart
 
                 JK_LogWritterText(ex, "FrmUpdationStart_DownloadFileCallBack29")
                 ' Only an exception whose message contains this exact text, which XmlException
-                ' gives for an empty XML file, fetches updater.xml again and loops. Any other
-                ' error is logged and the application exits.
-                If ex.Message.Contains("Root element is missing.") Then
-                    File.Delete(My.Application.Info.DirectoryPath + "\" + "updater.xml")
+                ' gives for an empty XML file, fetches the server's updater.xml into the download
+                ' folder again, waits for it and loops, at most three times. Any other error, or a
+                ' fourth, is logged and the application exits.
+                If ex.Message.Contains("Root element is missing.") AndAlso looptime < 3 Then
+                    looptime += 1
+                    File.Delete(My.Application.Info.DirectoryPath + "\" + downloadFolderName + "\" + "updater.xml")
                     Dim wdclient As New WebClient()
                     _activeDownloadClient = wdclient
                     Dim SourceURI = New Uri(SourceFile)
                     Dim destfilename As String = My.Application.Info.DirectoryPath + "\" + downloadFolderName + "\" + "updater.xml"
-                    wdclient.DownloadFileAsync(SourceURI, destfilename)
+                    Try
+                        wdclient.DownloadFile(SourceURI, destfilename)
+                    Catch downloadEx As Exception
+                        JK_LogWritterText(downloadEx, "FrmUpdationStart_DownloadFileCallBack30")
+                    End Try
                     Continue Do
                 End If
                 IO.File.AppendAllText(Logfilename, vbCrLf)

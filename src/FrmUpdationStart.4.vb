@@ -77,6 +77,9 @@ Partial Public Class FrmUpdationStart
                 File.AppendAllText(Logfilename, vbCrLf & ex.Message)
                 MsgBox(ex.Message, MsgBoxStyle.Information)
                 SafeLog(ex, "FrmUpdationStart_DownloadFileUnzip_BackupFolder")
+                ' Without a backup folder nothing is installed.
+                FinishCanceledUpdate()
+                Return
             End Try
 
             Try
@@ -118,6 +121,10 @@ Partial Public Class FrmUpdationStart
                     MsgBox("There is not enough space on the disk", MsgBoxStyle.Exclamation)
                     End
                 End If
+                ' Any other failed copy leaves the backup incomplete, so nothing is installed.
+                MsgBox(ex.Message, MsgBoxStyle.Information)
+                FinishCanceledUpdate()
+                Return
             End Try
             emailmsg.AppendLine("7. BACKUP COMPLETED. " & DateTime.Now.ToString())
             File.AppendAllText(Logfilename, vbCrLf & "7. BACKUP COMPLETED. " & DateTime.Now.ToString)

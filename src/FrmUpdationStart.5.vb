@@ -487,7 +487,7 @@ Partial Public Class FrmUpdationStart
             Try
                 subdir = ddir.CreateSubdirectory(dir.Name)
             Catch ex As Exception
-                subdir = New DirectoryInfo(sdir.FullName + "\" + dir.Name)
+                subdir = New DirectoryInfo(ddir.FullName + "\" + dir.Name)
             End Try
             ' recursive call for Copyfile for each subfolder
             CopyFileInWorkingdir_250219(dir.FullName, subdir.FullName)
@@ -502,8 +502,8 @@ Partial Public Class FrmUpdationStart
             Try
                 If System.IO.File.Exists(newfile.FullName) Then
                     ' If file already exist then check for file version
-                    If Not IsNothing(FileVersionInfo.GetVersionInfo(newfile.FullName).FileVersion) And Not IsNothing(FileVersionInfo.GetVersionInfo(newfile.FullName).FileVersion) Then
-                        If FileVersionInfo.GetVersionInfo(newfile.FullName).FileVersion < FileVersionInfo.GetVersionInfo(filename.FullName).FileVersion Then
+                    If Not IsNothing(FileVersionInfo.GetVersionInfo(newfile.FullName).FileVersion) And Not IsNothing(FileVersionInfo.GetVersionInfo(filename.FullName).FileVersion) Then
+                        If UpdateManifestComparer.CompareVersions(FileVersionInfo.GetVersionInfo(newfile.FullName).FileVersion, FileVersionInfo.GetVersionInfo(filename.FullName).FileVersion) < 0 Then
                             ' If file from PMS is old then don't replace or update old file with new file
                             check = 1
                         Else
@@ -524,9 +524,9 @@ Partial Public Class FrmUpdationStart
             End Try
 
             ' When no copy happened (a missing version or an exception), the source is copied only
-            ' if it is smaller than the existing destination file.
+            ' if it is smaller than an existing destination file.
             If (check = 0) Then
-                If filename.Length < newfile.Length Then
+                If newfile.Exists AndAlso filename.Length < newfile.Length Then
                     filename.CopyTo(Path.Combine(ddir.FullName, filename.Name), True)
                     check = 1
                 End If

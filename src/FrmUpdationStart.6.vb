@@ -32,7 +32,7 @@ Partial Public Class FrmUpdationStart
                 Try
                     ddDir = dDir.CreateSubdirectory(srcDir.Name)
                 Catch ex As Exception
-                    ddDir = New DirectoryInfo(sDir.FullName & "\" & srcDir.Name)
+                    ddDir = New DirectoryInfo(dDir.FullName & "\" & srcDir.Name)
                 End Try
 
                 ' A True from any subfolder sticks. A False from recursion never clears an earlier
@@ -325,9 +325,9 @@ Partial Public Class FrmUpdationStart
             Dim searcher As New System.Management.ManagementObjectSearcher(query)
             For Each wmiService As System.Management.ManagementObject In searcher.Get()
                 Dim pathName As String = wmiService("PathName").ToString()
-                ' PathName can carry arguments after the executable. The first space-separated
-                ' token, with quotes trimmed, is treated as the executable path.
-                Dim pathParts As String() = pathName.Split(" "c)
+                ' PathName can carry arguments after the executable. A quoted path runs to its
+                ' closing quote; otherwise the first space-separated token is the executable path.
+                Dim pathParts As String() = If(pathName.StartsWith(""""), pathName.Substring(1).Split(""""c), pathName.Split(" "c))
                 Dim executablePath As String = pathParts(0).Trim(""""c)
 
                 If File.Exists(executablePath) Then

@@ -10,6 +10,7 @@ Imports System.IO.Compression
 Imports System.Runtime.ExceptionServices
 
 Module GlobalErrorHandler
+    <ThreadStatic> Private _writingLogEntry As Boolean
 
     ''' <summary>
     ''' Handles all uncaught exception within the application which otherwise would have resulted in application crash.
@@ -50,6 +51,9 @@ Module GlobalErrorHandler
     ''' and, when ErrorLogM.txt exists, shows that entry in a message box.
     ''' </summary>
     Public Sub LogException(sender As Object, e As System.Runtime.ExceptionServices.FirstChanceExceptionEventArgs)
+        ' An exception thrown while the entry is appended raises FirstChanceException on this
+        ' thread again; that one is not logged, so the handler does not call itself without end.
+        If _writingLogEntry Then Return
 
         ' Define the path in the base directory for the log file
         Dim baseDirectory As String = AppDomain.CurrentDomain.BaseDirectory
@@ -66,10 +70,9 @@ Module GlobalErrorHandler
 
         Try
             ' Use StackTrace to get detailed stack frames including line numbers
-            Dim trace As New StackTrace(True)
-            ' StackTrace(True) captures the current call stack at logging time, so LogException's
-            ' own frames appear. The exception's StackTrace is used only when no frames were
-            ' captured.
+            Dim trace As New StackTrace(e.Exception, True)
+            ' The frames are the exception's own, from where it was thrown. Its StackTrace text is
+            ' used only when no frames were captured.
             Dim frames As StackFrame() = trace.GetFrames()
 
             If frames IsNot Nothing Then
@@ -132,10 +135,12 @@ Module GlobalErrorHandler
         Try
             ' Each entry opens, appends and closes the file. Failures are ignored so the handler
             ' itself does not throw here.
+            _writingLogEntry = True
             File.AppendAllText(errorLogPath, logEntry)
         Catch
             ' Suppress logging errors if the log file cannot be written
         End Try
+        _writingLogEntry = False
 
     End Sub
 
@@ -181,8 +186,12 @@ Module GlobalErrorHandler
                 End Using
             End Using
         Catch ex As Exception
-            ' Catch any file access issues and log the error
-            File.AppendAllText(logFilePath, $"[ERROR WHILE LOGGING PMSWNET] {DateTime.Now}: {ex.Message}: {functionName}: {formName}: {exceptionMessage}" & Environment.NewLine)
+            ' Catch any file access issues and log the error. When the file is still held, the
+            ' line is lost.
+            Try
+                File.AppendAllText(logFilePath, $"[ERROR WHILE LOGGING PMSWNET] {DateTime.Now}: {ex.Message}: {functionName}: {formName}: {exceptionMessage}" & Environment.NewLine)
+            Catch
+            End Try
         End Try
 
         ' Format log entry as JSON

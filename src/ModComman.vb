@@ -47,7 +47,7 @@ Module ModComman
         If totalsizeInByte <> 0 Then
             Dim ssize As Double = (totalsizeInByte / copysizeByte) * etime.TotalMilliseconds
             etime = TimeSpan.FromMilliseconds(ssize)
-            If etime.Seconds < 1 Then
+            If etime.TotalSeconds < 1 Then
                 etime = TimeSpan.FromSeconds(3)
             End If
         End If
@@ -123,7 +123,7 @@ Module ModComman
         LineNo = Right(st.ToString, st.ToString.Length - st.ToString.LastIndexOf(":line") - 5)
         meno = String.Empty
         For Each st1 As StackFrame In st.GetFrames()
-            meno = st1.GetMethod.Name & vbCrLf
+            meno &= st1.GetMethod.Name & vbCrLf
         Next
         My.Computer.FileSystem.WriteAllText(Application.StartupPath & "\OPERATION\ERROR\PmsUpdaterLog\" & frmName & "_Err.txt", "  LN: -" & LineNo & "  -Run Time Ex:(" & err.Message & ") Fun:" & meno & vbCrLf, True)
     End Sub 'JK_LogWritterText

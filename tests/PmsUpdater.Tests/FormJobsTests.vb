@@ -44,7 +44,7 @@ Public Class FormJobsTests
             Assert.Equal("Pmsw_Gst.zip", missing(0).Cells("colFile").Value)
             Assert.Equal(Path.Combine(folder, "Pmsw_Gst.zip"), missing(0).Cells("colExpectedPath").Value)
             Assert.Equal("http://telsavia.example/fl/dfile/download/PMSW/Pmsw_Gst.zip", missing(0).Cells("colDownloadUrl").Value)
-            Assert.True(form.btnNext.Enabled)
+            Assert.False(form.btnNext.Enabled)
         End Using
     End Sub
 
@@ -59,8 +59,10 @@ Public Class FormJobsTests
             Assert.True(form.Result.Bypass)
             Assert.True(form.btnNext.Enabled)
 
+            form.btnNext.Focus()
             CallPrivate(form, "BtnNext_Click", form.btnNext, EventArgs.Empty)
             Assert.True(form.Result.nextStep)
+            Assert.True(form.Result.Bypass)
             Assert.False(form.Visible)
         End Using
     End Sub
@@ -108,6 +110,19 @@ Public Class FormJobsTests
             Assert.Equal("Selected Server: Server2 | Ready to install: 1 | Skipped optional: 1", form.lblUpdateSummary.Text)
             Assert.Equal("Server Version: 11.50.00", form.labnversion.Text)
             Assert.True(form.btnAllow.Enabled)
+        End Using
+
+        ' A server that can't give its updater.xml: the caption says so and the link can be tried again.
+        File.Delete(Path.Combine(ServerRoot, "telsavia.example", "updater.xml"))
+        Using form As New FrmConformForNewVersion()
+            form.Show()
+            Application.DoEvents()
+            form.txtpwd.Text = "admin"
+            CallPrivate(form, "txtpwd_KeyDown", form.txtpwd, New KeyEventArgs(Keys.Enter))
+
+            Assert.Equal("The update server could not be reached." & vbCrLf & "Please try again later.", form.Label2.Text)
+            Assert.True(form.SourceLink.Enabled)
+            Assert.Empty(Application.OpenForms.OfType(Of JK_FrmWaitForConfirmation)())
         End Using
     End Sub
 

@@ -32,6 +32,12 @@ Public Class LoggingAndHelpersTests
 
         Assert.EndsWith(": FrmUpdationStart : DownloadFileUnzip : package verified", File.ReadAllLines(operationLog).Last())
         Assert.Contains("""level"": ""INFO""", File.ReadAllText(Path.Combine(Application.StartupPath, "ErrorLog.txt")))
+
+        ' Another writer holds PMSWNET.txt: that line is lost, the call still returns and writes its entry.
+        Using held As New FileStream(operationLog, FileMode.Append, FileAccess.Write, FileShare.None)
+            GlobalErrorHandler.LogMessage("log held", "DownloadFileUnzip", "FrmUpdationStart")
+        End Using
+        Assert.Contains("""message"": ""log held""", File.ReadAllText(Path.Combine(Application.StartupPath, "ErrorLog.txt")))
     End Sub
 
     <Fact>

@@ -122,4 +122,29 @@ Public Class UpdateRulesTests
         state.ExtractionSucceeded = False
         Assert.False(PackageInstallVerifier.ValidatePackage(state, _folder).Succeeded)
     End Sub
+
+    <Fact>
+    Public Sub InstallCopyReplacesOlderFilesKeepsNewerOnesAndLeavesTheSourceWhole()
+        ' FileVersion 1.0.0.0 and 8.0.x.
+        Dim olderFile As String = GetType(FrmStartup).Assembly.Location
+        Dim newerFile As String = GetType(System.Resources.Extensions.DeserializingResourceReader).Assembly.Location
+        Dim source As String = Directory.CreateDirectory(Path.Combine(_folder, "update")).FullName
+        Dim target As String = Directory.CreateDirectory(Path.Combine(_folder, "install")).FullName
+        File.Copy(newerFile, Path.Combine(source, "lib.dll"))
+        File.Copy(olderFile, Path.Combine(target, "lib.dll"))
+        File.Copy(olderFile, Path.Combine(source, "old.dll"))
+        File.Copy(newerFile, Path.Combine(target, "old.dll"))
+
+        Using form As New FrmUpdationStart()
+            CallPrivate(form, "CopyFileInWorkingdir_250219", source, target)
+            Assert.Equal(File.ReadAllBytes(newerFile), File.ReadAllBytes(Path.Combine(target, "lib.dll")))
+            Assert.Equal(File.ReadAllBytes(newerFile), File.ReadAllBytes(Path.Combine(target, "old.dll")))
+
+            ' A file in the install folder has the name of a package folder, so that folder can't be made.
+            WriteFile(Path.Combine("update", "Reports", "templates.txt"), "Report templates 2.1")
+            WriteFile(Path.Combine("install", "Reports"), "")
+            Assert.True(CallPrivate(form, "CopyFileInWorkingdir", source, target))
+            Assert.Equal("Report templates 2.1", File.ReadAllText(Path.Combine(source, "Reports", "templates.txt")))
+        End Using
+    End Sub
 End Class
