@@ -216,7 +216,7 @@ ErrHandler:
         IncludeAdvancePackages = False
         Label2.Text = ConfirmationCaption
         Application.DoEvents()
-        If CInt(ProdId) > 1 Then
+        If ProdId > 1 Then
             SourceLink.Enabled = False
         End If
         laboversion.Visible = True
@@ -387,7 +387,7 @@ ErrHandler:
 
     Friend Shared Function GetProductPackageName() As String
         Try
-            Select Case CInt(ProdId)
+            Select Case ProdId
                 Case 2
                     Return "TMS_Gst.zip"
                 Case 3

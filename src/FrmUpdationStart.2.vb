@@ -70,8 +70,7 @@ Partial Public Class FrmUpdationStart
         Me.ShowInTaskbar = True
         Me.TopMost = False
         SwitchToThisWindow(Me.Handle, True)
-        ' 6 is SW_MINIMIZE.
-        ShowWindow(Me.Handle, 6)
+        ShowWindow(Me.Handle, SW_MINIMIZE)
 
         Application.DoEvents()
     End Sub

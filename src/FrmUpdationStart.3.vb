@@ -334,9 +334,9 @@ Partial Public Class FrmUpdationStart
                             ' The default package element is read first. ProdId 2 and 3 replace it
                             ' with their own package's element.
                             newversion = versionAvailable.Elements("Pmsw_Gst.zip").Value
-                            If CInt(ProdId) = 2 Then
+                            If ProdId = 2 Then
                                 newversion = versionAvailable.Elements("TMS_Gst.zip").Value
-                            ElseIf CInt(ProdId) = 3 Then
+                            ElseIf ProdId = 3 Then
                                 newversion = versionAvailable.Elements("LHMS_Gst.zip").Value
                             End If
                             ' In this branch the new updater.xml is not copied over the current

@@ -391,7 +391,7 @@ Partial Public Class FrmUpdationStart
                     Dim strMsgText As String = ""
                     Dim strNotifer As String = ""
                     Try
-                        Select Case CInt(ProdId)
+                        Select Case ProdId
                             Case 0, 1
                                 restartCode = "01"
                                 strMsgText = "Required Restart Your System To Finish PMS Installation."
@@ -408,7 +408,7 @@ Partial Public Class FrmUpdationStart
                     Catch
                     End Try
 
-                    My.Computer.FileSystem.WriteAllText(Path.Combine(My.Application.Info.DirectoryPath, "allowReStartSys.txt"), "" & restartCode, False)
+                    My.Computer.FileSystem.WriteAllText(Path.Combine(My.Application.Info.DirectoryPath, "allowReStartSys.txt"), restartCode, False)
                     My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run", True).SetValue(Application.ProductName, Application.ExecutablePath)
 
                     Me.Hide()
@@ -469,11 +469,11 @@ Partial Public Class FrmUpdationStart
 
             Me.Hide()
 
-            If CInt(ProdId) = 0 OrElse CInt(ProdId) = 1 Then
+            If ProdId = 0 OrElse ProdId = 1 Then
                 installsoftware("Pmsw_Gst.exe", True)
-            ElseIf CInt(ProdId) = 2 Then
+            ElseIf ProdId = 2 Then
                 installsoftware("TMS_Gst.exe", True)
-            ElseIf CInt(ProdId) = 3 Then
+            ElseIf ProdId = 3 Then
                 installsoftware("LHMS.exe", True)
             End If
 

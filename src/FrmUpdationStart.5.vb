@@ -126,9 +126,8 @@ Partial Public Class FrmUpdationStart
 
     Private Function GetRequiredLaunchExecutableName() As String
         Try
-            ' A ProdId that does not convert to an integer lands in the empty Catch. Any value
-            ' other than 2 or 3 falls through to "Pmsw_Gst.exe".
-            Select Case CInt(ProdId)
+            ' Any ProdId other than 2 or 3 falls through to "Pmsw_Gst.exe".
+            Select Case ProdId
                 Case 2
                     Return "TMS_Gst.exe"
                 Case 3

@@ -222,7 +222,7 @@ Partial Public Class FrmUpdationStart
         Get
             Dim cp As CreateParams = MyBase.CreateParams
             ' Adds the drop shadow class style to the form window.
-            cp.ClassStyle = cp.ClassStyle Or (CS_DROPSHADOW)
+            cp.ClassStyle = cp.ClassStyle Or CS_DROPSHADOW
             Return cp
         End Get
     End Property

@@ -216,7 +216,7 @@ Module GlobalErrorHandler
         If File.Exists(errorLogMPath) Then
             Try
                 ' Show the message box with the timestamp included
-                MessageBox.Show($"{formattedMessage}", "Log Info", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                MessageBox.Show(formattedMessage, "Log Info", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Catch
                 ' Suppress any error during message box display
             End Try

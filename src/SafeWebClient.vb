@@ -121,7 +121,7 @@ Friend Module SafeHttpRequestFactory
             Throw New NotSupportedException("Only HTTP and HTTPS URLs are supported: " & address.AbsoluteUri)
         End If
 
-        Return CType(WebRequest.CreateHttp(address), HttpWebRequest)
+        Return WebRequest.CreateHttp(address)
     End Function
 End Module
 
