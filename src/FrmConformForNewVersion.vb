@@ -39,9 +39,7 @@ ErrHandler:
         Try
             Using searcher As New ManagementObjectSearcher("SELECT Version FROM Win32_OperatingSystem")
                 For Each os As ManagementObject In searcher.Get()
-                    Dim versionString As String = os("Version").ToString()
-                    Dim actualVersion As New Version(versionString)
-                    Return actualVersion
+                    Return New Version(os("Version").ToString())
                 Next
             End Using
         Catch ex As Exception
@@ -156,7 +154,6 @@ ErrHandler:
                                       TimeSpan.FromSeconds(10))
                     End If
                 End Using
-            Else
             End If
 
         Catch ex As Exception
@@ -428,12 +425,8 @@ ErrHandler:
         Dim pmsserver2version As String = ""
 
         Try
-            Dim xdoc As XDocument = Nothing
-            xdoc = UpdaterXmlLoader.Load(My.Application.Info.DirectoryPath & "\" & downloadFolderName & "\updater.xml")
-            Dim updater = From updater2 In xdoc.Descendants()
-                              Select updater2
-
-            pmsserver2version = updater.Elements("Pmsw_Gst.zip").Value
+            Dim xdoc As XDocument = UpdaterXmlLoader.Load(My.Application.Info.DirectoryPath & "\" & downloadFolderName & "\updater.xml")
+            pmsserver2version = xdoc.Descendants().Elements("Pmsw_Gst.zip").Value
             Return pmsserver2version
         Catch ex As Exception
             Return pmsserver2version

@@ -174,7 +174,7 @@ Partial Class FrmStartup
             Dim baseUrl As String = GetBaseUrlForProduct(SelectedProductFile)
             Dim jsonUrl As String = baseUrl & "softwarelist.json"
             Using cli As New WebClientEx() With {.RequestTimeout = 6000, .Encoding = System.Text.Encoding.UTF8}
-                Dim json As String = cli.DownloadString(jsonUrl)
+                cli.DownloadString(jsonUrl)
             End Using
             SetStatus($"Software list loaded for {SelectedProductFile}.")
         Catch ex As Exception

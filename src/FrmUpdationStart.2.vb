@@ -188,12 +188,6 @@ Partial Public Class FrmUpdationStart
         End Try
 
         Try
-            If Not System.IO.File.Exists(My.Application.Info.DirectoryPath & "\" & downloadFolderName & "\pmsdninfo.dat") Then
-
-            Else
-
-            End If
-
             If Not System.IO.Directory.Exists(My.Application.Info.DirectoryPath & "\" & downloadFolderName) Then
                 System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath & "\" & downloadFolderName)
             End If

@@ -229,7 +229,7 @@ Partial Public Class FrmUpdationStart
                 Dim infoDatFileXml = UpdaterXmlLoader.Load(infoDatFile)
 
                 Dim filesNames As New ArrayList()
-                Dim fieldNames As IEnumerable(Of XElement) = infoDatFileXml.Descendants().Select(Function(updater) updater)
+                Dim fieldNames As IEnumerable(Of XElement) = infoDatFileXml.Descendants()
 
                 ' A failed comparison is thrown into the Catch below, which logs it and exits
                 ' unless the message matches the empty-XML case.
@@ -330,7 +330,7 @@ Partial Public Class FrmUpdationStart
                     If filesNames.Count = 0 Then
                         If JK_CheckValues(arrValues, "PmsBackupCompleted") = False Then
                             Dim xmlFileDownloaded As XDocument = UpdaterXmlLoader.Load(My.Application.Info.DirectoryPath + "\" + downloadFolderName + "\" + "updater.xml")
-                            Dim versionAvailable As IEnumerable(Of XElement) = xmlFileDownloaded.Descendants().Select(Function(updater) updater)
+                            Dim versionAvailable As IEnumerable(Of XElement) = xmlFileDownloaded.Descendants()
                             ' The default package element is read first. ProdId 2 and 3 replace it
                             ' with their own package's element.
                             newversion = versionAvailable.Elements("Pmsw_Gst.zip").Value
@@ -351,13 +351,11 @@ Partial Public Class FrmUpdationStart
                             Else
                                 MessageBox.Show("Your Software Is Updated ." & vbCrLf & "Version " & newversion, "PMS", MessageBoxButtons.OK, MessageBoxIcon.Information)
                                 Try
-                                    Dim newDatFile1 As String = My.Application.Info.DirectoryPath + "\" + downloadFolderName + "\" + "updater.xml"
-                                    Dim oldDatFile1 As String = My.Application.Info.DirectoryPath + "\" + "updater.xml" 'current file path
-                                    If New FileInfo(newDatFile1).Exists Then
+                                    If New FileInfo(infoDatFile).Exists Then
                                         ' The current file is deleted, then the new one is copied
                                         ' over it with overwrite.
-                                        File.Delete(oldDatFile1)
-                                        File.Copy(newDatFile1, oldDatFile1, True)
+                                        File.Delete(oldDatFile)
+                                        File.Copy(infoDatFile, oldDatFile, True)
                                         Application.DoEvents()
                                     End If
                                 Catch ex As Exception
@@ -382,7 +380,6 @@ Partial Public Class FrmUpdationStart
                                 ' ServiceController.Stop throws if the service is missing or not
                                 ' running. That is caught and logged, so closing still goes ahead.
                                 Dim servicejk As New ServiceController("WinServiceAUNet4")
-                                Dim ismachine As Boolean = True
                                 servicejk.Stop()
                                 servicejk.Refresh()
                             Catch ex As Exception

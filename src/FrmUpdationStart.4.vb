@@ -26,8 +26,6 @@ Partial Public Class FrmUpdationStart
 
         PictureBox1.Visible = False
 
-        Dim i As Integer = 0
-
         Dim IstDownoadsucesess As Boolean = False
 
         Try
@@ -49,7 +47,6 @@ Partial Public Class FrmUpdationStart
 
         KillMatchingProcesses(False)
 
-        Dim message As String = ""
         Try
             If _stopRequested Then
                 FinishCanceledUpdate()
@@ -176,9 +173,6 @@ Partial Public Class FrmUpdationStart
                 EnsureEmptyDir(tempUpdateDir)
                 Dim extractRootDir As String = Path.Combine(tempUpdateDir, "_extract")
                 EnsureEmptyDir(extractRootDir)
-                Dim backupMdbName As String = System.DBNull.Value.ToString()
-                Dim pmsMdbName As String = ""
-                Dim fromZipMdbName As String = ""
                 Dim packageZipPaths As New ArrayList()
 
                 If installAllFile Is Nothing OrElse installAllFile.Count = 0 Then

@@ -472,7 +472,6 @@ Partial Public Class FrmUpdationStart
 
     ' Copies updated files in Working directory(main folder) to actual folder
     Private Function CopyFileInWorkingdir_250219(sdirstr As String, ddirstr As String)
-        Dim returnfunc As Object = Nothing
         ' get the file attributes for directory
         ' and separate the directory in different parts 
         Dim sdir As New DirectoryInfo(sdirstr)
@@ -532,7 +531,7 @@ Partial Public Class FrmUpdationStart
             End If
         Next
         ' This function always returns Nothing.
-        Return returnfunc
+        Return Nothing
     End Function
 
 End Class

@@ -148,10 +148,6 @@ Partial Public Class FrmUpdationStart
                             ' The source is larger, so the copy overwrites the target without a
                             ' separate delete.
                             Try
-                                Try
-                                Catch ex As Exception
-                                    bRes = True
-                                End Try
                                 srcFile.CopyTo(Path.Combine(dDir.FullName, srcFile.Name), True)
                                 Application.DoEvents()
                                 bCopyFileInFolder = 1
@@ -369,8 +365,6 @@ Partial Public Class FrmUpdationStart
     ''' </summary>
     Public Sub StartProcessAsAdministrator(path As String, Optional runas As Integer = 0, Optional show As Integer = 0)
         On Error Resume Next
-        Dim proc As Process = Nothing
-
         Dim startinfo As ProcessStartInfo = New ProcessStartInfo()
 
         startinfo.FileName = path
@@ -394,7 +388,7 @@ Partial Public Class FrmUpdationStart
         ' The runas verb is honoured only with UseShellExecute set to True.
         startinfo.UseShellExecute = True  'Requests elevation
 
-        proc = Process.Start(startinfo)
+        Process.Start(startinfo)
     End Sub
 
 End Class

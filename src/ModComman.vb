@@ -26,7 +26,6 @@ Module ModComman
         Dim etime As TimeSpan = New TimeSpan()
         Dim FileCopyt, ft As FileInfo
         Dim copysizeByte As Long = 0
-        Dim strtime As String = ""
         _stopWatch.Start()
         ft = New FileInfo(Path.Combine(My.Application.Info.DirectoryPath, "Pmsw_Gst.exe"))
         If File.Exists(ft.FullName) Then
@@ -51,10 +50,9 @@ Module ModComman
                 etime = TimeSpan.FromSeconds(3)
             End If
         End If
-        strtime = String.Format("{0:00}:{1:00}:{2:00}",
+        Return String.Format("{0:00}:{1:00}:{2:00}",
                                               etime.Hours,
                                               etime.Minutes, etime.Seconds)
-        Return strtime
     End Function
     Public Function getDirSize(ByVal d As DirectoryInfo, Optional ByVal addsubdr As Boolean = False) As Long
         On Error Resume Next
