@@ -80,7 +80,7 @@ Partial Public Class FrmUpdationStart
             End Try
 
             Try
-                ' 1) Explicit OLD-file exclusions (case-insensitive)
+                ' Explicit OLD-file exclusions (case-insensitive)
                 Dim folderFiles() As String = GetBackupCandidateFiles()
                 pbrDownload.Value = 0
                 pbrDownload.Maximum = Math.Max(1, folderFiles.Length)
@@ -279,9 +279,7 @@ Partial Public Class FrmUpdationStart
                     SafeLog(ex, "FrmUpdationStart_DownloadFileUnzip_CleanupExtractRoot")
                 End Try
 
-                '=== 11. END --------Extract Files From Zip Files----------------
-
-                ' 15. Now copying files from temp update directory to installing directory
+                ' Now copying files from temp update directory to installing directory
 
                 IstDownoadsucesess = CopyFileInWorkingdir(tempUpdateDir, My.Application.Info.DirectoryPath)
 
