@@ -283,11 +283,11 @@ ErrHandler:
         SourceFile = serverUrl & "updater.xml"
         ClearSelectedServerCheckpoint()
 
-        Dim thread1 As New System.Threading.Thread(AddressOf ShowWait)
-        thread1.SetApartmentState(ApartmentState.STA)
-        thread1.Start()
+        Dim waitThread As New System.Threading.Thread(AddressOf ShowWait)
+        waitThread.SetApartmentState(ApartmentState.STA)
+        waitThread.Start()
 
-        Dim fileDownloadStatus As Boolean
+        Dim updateAvailable As Boolean
         Dim updateSummary As UpdateAvailabilitySummary
         Try
             Using downloader As New WebClient()
@@ -302,10 +302,10 @@ ErrHandler:
             Exit Sub
         End Try
 
-        fileDownloadStatus = CheckUpdate(SourcePath, "")
+        updateAvailable = CheckUpdate(SourcePath, "")
         updateSummary = ShowUpdateSummary(serverName)
 
-        If fileDownloadStatus AndAlso updateSummary IsNot Nothing AndAlso updateSummary.DownloadablePackages > 0 Then
+        If updateAvailable AndAlso updateSummary IsNot Nothing AndAlso updateSummary.DownloadablePackages > 0 Then
             Label2.Text = ConfirmationCaption
             RefreshPackageVersionLabels()
             btnAllow.Enabled = True

@@ -49,10 +49,10 @@ Partial Class FrmStartup
     Private Sub FrmStartup_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         EnsureProductCombo()
         btnNext.Enabled = False
-        Dim DOtnet As New helper_Dotnet()
+        Dim dotNetHelper As New helper_Dotnet()
         Text = "Startup Checks"
         Result = New StartupResult()
-        DOtnet.LoadDotNetRequirementRow(DataGridViewRequrments, Result.allRequiredStatus)
+        dotNetHelper.LoadDotNetRequirementRow(DataGridViewRequrments, Result.allRequiredStatus)
         TextBoxFilePath.Text = Result.InstallPath
         ' EnsureProductCombo has already filled the list, so this only refills it if the list is
         ' empty.
@@ -169,14 +169,14 @@ Partial Class FrmStartup
             End Try
             ' TryCast yields Nothing when no string item is selected, and that falls back to
             ' "PMS".
-            Dim SelectedProductFile = TryCast(ComboBoxSoftwareSelection.SelectedItem, String)
-            If String.IsNullOrWhiteSpace(SelectedProductFile) Then SelectedProductFile = "PMS"
-            Dim baseUrl As String = GetBaseUrlForProduct(SelectedProductFile)
+            Dim selectedProduct = TryCast(ComboBoxSoftwareSelection.SelectedItem, String)
+            If String.IsNullOrWhiteSpace(selectedProduct) Then selectedProduct = "PMS"
+            Dim baseUrl As String = GetBaseUrlForProduct(selectedProduct)
             Dim jsonUrl As String = baseUrl & "softwarelist.json"
             Using cli As New WebClientEx() With {.RequestTimeout = 6000, .Encoding = System.Text.Encoding.UTF8}
                 cli.DownloadString(jsonUrl)
             End Using
-            SetStatus($"Software list loaded for {SelectedProductFile}.")
+            SetStatus($"Software list loaded for {selectedProduct}.")
         Catch ex As Exception
             SetStatus($"Could not load software list: {ex.Message}")
         End Try

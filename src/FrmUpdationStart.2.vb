@@ -195,27 +195,27 @@ Partial Public Class FrmUpdationStart
             System.IO.File.AppendAllText(Logfilename, vbNewLine & "Selected SourceFile: " & SourceFile)
             System.IO.File.AppendAllText(Logfilename, vbNewLine & "Selected download folder: " & IO.Path.Combine(My.Application.Info.DirectoryPath, downloadFolderName))
 
-            Dim client2 = New WebClient()
-            ' Kept in a field because client2 goes out of scope when Load returns while the
+            Dim client = New WebClient()
+            ' Kept in a field because client goes out of scope when Load returns while the
             ' download is still running.
-            _activeDownloadClient = client2
+            _activeDownloadClient = client
             ' A malformed SourceFile throws here, which reaches the catch below and ends the
             ' process.
-            Dim uri2 = New Uri(SourceFile)
-            Dim path2 = My.Application.Info.DirectoryPath & "\" & downloadFolderName & "\updater.xml"
+            Dim manifestUri = New Uri(SourceFile)
+            Dim manifestPath = My.Application.Info.DirectoryPath & "\" & downloadFolderName & "\updater.xml"
 
-            AddHandler client2.DownloadProgressChanged, AddressOf DownloadProgressCallback
+            AddHandler client.DownloadProgressChanged, AddressOf DownloadProgressCallback
 
             ' The lambda adapts the two-argument DownloadFileCompleted event to the three-argument
             ' callback, always passing False, and runs it on this form's thread (Mono raises the
             ' event on the first UI thread).
-            AddHandler client2.DownloadFileCompleted, Sub(a, k) Me.BeginInvoke(New MethodInvoker(Sub() DownloadFileCallBack2(a, k, False)))
+            AddHandler client.DownloadFileCompleted, Sub(a, k) Me.BeginInvoke(New MethodInvoker(Sub() DownloadFileCallBack2(a, k, False)))
             stw = New Stopwatch()
 
             stw.Start()
             ' DownloadFileAsync returns at once, so Load finishes before the file arrives;
             ' progress and completion are raised later through the handlers above.
-            client2.DownloadFileAsync(uri2, path2)
+            client.DownloadFileAsync(manifestUri, manifestPath)
             Application.DoEvents()
 
         Catch ex As Exception
@@ -235,9 +235,8 @@ Partial Public Class FrmUpdationStart
 
     Private Sub DownloadProgressCallback(sender As Object, e As DownloadProgressChangedEventArgs)
         CheckForIllegalCrossThreadCalls = False
-        ' Stores the expected total size, not the bytes received so far; WebClient reports -1 when
-        ' the server sends no length.
-        BytesReceivedjk = e.TotalBytesToReceive
+        ' WebClient reports -1 when the server sends no length.
+        TotalBytesToReceivejk = e.TotalBytesToReceive
 
     End Sub
 

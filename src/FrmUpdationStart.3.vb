@@ -224,28 +224,28 @@ Partial Public Class FrmUpdationStart
         ' the handler below repeats it.
         Do
             Try
-                Dim infoDatFile As String = My.Application.Info.DirectoryPath + "\" + downloadFolderName + "\" + "updater.xml" 'New file path
-                Dim oldDatFile As String = My.Application.Info.DirectoryPath + "\" + "updater.xml" 'current file path
-                Dim infoDatFileXml = UpdaterXmlLoader.Load(infoDatFile)
+                Dim newManifestFile As String = My.Application.Info.DirectoryPath + "\" + downloadFolderName + "\" + "updater.xml"
+                Dim currentManifestFile As String = My.Application.Info.DirectoryPath + "\" + "updater.xml"
+                Dim newManifestXml = UpdaterXmlLoader.Load(newManifestFile)
 
                 Dim filesNames As New ArrayList()
-                Dim fieldNames As IEnumerable(Of XElement) = infoDatFileXml.Descendants()
+                Dim manifestElements As IEnumerable(Of XElement) = newManifestXml.Descendants()
 
                 ' A failed comparison is thrown into the Catch below, which logs it and exits
                 ' unless the message matches the empty-XML case.
-                Dim updateCompareResult = UpdateManifestComparer.CompareFiles(infoDatFile, oldDatFile, My.Application.Info.DirectoryPath)
+                Dim updateCompareResult = UpdateManifestComparer.CompareFiles(newManifestFile, currentManifestFile, My.Application.Info.DirectoryPath)
                 If Not updateCompareResult.IsValid Then
                     Throw New Exception(updateCompareResult.ErrorMessage)
                 End If
 
-                Dim FileSizeinFile As Integer = 0
+                Dim progressStep As Integer = 0
                 Dim totalFileCount As Integer
                 If MissingOnly Then
                     ' These totals do not apply IsPlainPackageFileName, so lbtotalFiles can be
                     ' higher than the number of packages actually queued.
                     totalFileCount = updateCompareResult.ChangedFiles.Where(Function(change) AdvancePackagePolicy.ShouldProcess(change.FileName, IncludeAdvancePackages)).Count()
                 Else
-                    totalFileCount = fieldNames.Where(Function(element) Not element.Name.LocalName.Equals("updater", StringComparison.OrdinalIgnoreCase) AndAlso Not element.Name.LocalName.Equals("version", StringComparison.OrdinalIgnoreCase) AndAlso AdvancePackagePolicy.ShouldProcess(element.Name.LocalName, IncludeAdvancePackages)).Count()
+                    totalFileCount = manifestElements.Where(Function(element) Not element.Name.LocalName.Equals("updater", StringComparison.OrdinalIgnoreCase) AndAlso Not element.Name.LocalName.Equals("version", StringComparison.OrdinalIgnoreCase) AndAlso AdvancePackagePolicy.ShouldProcess(element.Name.LocalName, IncludeAdvancePackages)).Count()
                 End If
 
                 lbtotalFiles.Text = totalFileCount
@@ -254,14 +254,14 @@ Partial Public Class FrmUpdationStart
                 ' Keeps the bar's range at least 1 even when no file is counted.
                 ProgressBar1.Maximum = Math.Max(1, totalFileCount)
                 ' Each queued package moves the bar by exactly one step.
-                FileSizeinFile = 1
+                progressStep = 1
                 Application.DoEvents()
                 emailmsg.AppendLine("2. VERIFICATION START. " + System.DateTime.Now.ToString())
                 IO.File.AppendAllText(Logfilename, vbCrLf)
                 IO.File.AppendAllText(Logfilename, "2. VERIFICATION START. " + System.DateTime.Now.ToString())
 
                 If Not MissingOnly Then
-                    For Each element In fieldNames
+                    For Each element In manifestElements
                         If _stopRequested Then
                             FinishCanceledUpdate()
                             Return
@@ -289,7 +289,7 @@ Partial Public Class FrmUpdationStart
                         ' Shows the value before the increment, so the label trails the bar by
                         ' one.
                         lbtotalvFiles.Text = ProgressBar1.Value
-                        ProgressBar1.Increment(FileSizeinFile)
+                        ProgressBar1.Increment(progressStep)
                         Application.DoEvents()
 
                     Next
@@ -313,7 +313,7 @@ Partial Public Class FrmUpdationStart
                         End If
 
                         lbtotalvFiles.Text = ProgressBar1.Value
-                        ProgressBar1.Increment(FileSizeinFile)
+                        ProgressBar1.Increment(progressStep)
                         Application.DoEvents()
                         Try
                             jkBackupFile.Add(elementName)
@@ -351,11 +351,11 @@ Partial Public Class FrmUpdationStart
                             Else
                                 MessageBox.Show("Your Software Is Updated ." & vbCrLf & "Version " & newversion, "PMS", MessageBoxButtons.OK, MessageBoxIcon.Information)
                                 Try
-                                    If New FileInfo(infoDatFile).Exists Then
+                                    If New FileInfo(newManifestFile).Exists Then
                                         ' The current file is deleted, then the new one is copied
                                         ' over it with overwrite.
-                                        File.Delete(oldDatFile)
-                                        File.Copy(infoDatFile, oldDatFile, True)
+                                        File.Delete(currentManifestFile)
+                                        File.Copy(newManifestFile, currentManifestFile, True)
                                         Application.DoEvents()
                                     End If
                                 Catch ex As Exception

@@ -26,7 +26,7 @@ Partial Public Class FrmUpdationStart
 
         PictureBox1.Visible = False
 
-        Dim IstDownoadsucesess As Boolean = False
+        Dim restartRequired As Boolean = False
 
         Try
             StopServiceIfRunning("AutoBackupService", 10)
@@ -281,7 +281,7 @@ Partial Public Class FrmUpdationStart
 
                 ' Now copying files from temp update directory to installing directory
 
-                IstDownoadsucesess = CopyFileInWorkingdir(tempUpdateDir, My.Application.Info.DirectoryPath)
+                restartRequired = CopyFileInWorkingdir(tempUpdateDir, My.Application.Info.DirectoryPath)
 
                 If _stopRequested Then
                     FinishCanceledUpdate()
@@ -300,12 +300,12 @@ Partial Public Class FrmUpdationStart
                         result.FailureMessage = verification.FailureMessage
                         failedPackages.Add(result.PackageName)
                         File.AppendAllText(Logfilename, vbCrLf & "Package not promoted: " & result.PackageName & " - " & verification.FailureMessage)
-                        If IstDownoadsucesess AndAlso result.ExtractionSucceeded AndAlso result.Files.Count > 0 Then
+                        If restartRequired AndAlso result.ExtractionSucceeded AndAlso result.Files.Count > 0 Then
                             partialPackages.Add(result)
                         End If
                     End If
                 Next
-                IstDownoadsucesess = IstDownoadsucesess AndAlso partialPackages.Count > 0
+                restartRequired = restartRequired AndAlso partialPackages.Count > 0
 
                 Dim allDownloadedPackagesInstalled As Boolean = installResults.Count > 0 AndAlso successfulPackages.Count = installResults.Count
                 Dim installationSucceeded As Boolean = False
@@ -325,7 +325,7 @@ Partial Public Class FrmUpdationStart
                     End If
 
                     ApplyImmediatePackageManifest(successfulPackages, allDownloadedPackagesInstalled)
-                    If IstDownoadsucesess Then
+                    If restartRequired Then
                         SavePendingUpdateManifestForRestart(partialPackages)
                     End If
                     installationSucceeded = True
@@ -361,7 +361,7 @@ Partial Public Class FrmUpdationStart
                     Return
                 End If
 
-                If IstDownoadsucesess Then
+                If restartRequired Then
 
                     Dim datFile As String = Path.Combine(My.Application.Info.DirectoryPath, downloadFolderName, "pmsdninfo.dat")
                     If File.Exists(datFile) Then

@@ -259,10 +259,10 @@ Partial Public Class FrmUpdationStart
                             s.WaitForStatus(ServiceProcess.ServiceControllerStatus.Stopped, TimeSpan.FromSeconds(waitSeconds))
                             Return True
                         Catch ioe As InvalidOperationException
-                            Dim win32Restarting = TryCast(ioe.InnerException, System.ComponentModel.Win32Exception)
+                            Dim win32Error = TryCast(ioe.InnerException, System.ComponentModel.Win32Exception)
                             ' Win32 error 1062 means the service is not active. A Stop on an
                             ' already stopped service counts as success.
-                            If win32Restarting IsNot Nothing AndAlso win32Restarting.NativeErrorCode = 1062 Then
+                            If win32Error IsNot Nothing AndAlso win32Error.NativeErrorCode = 1062 Then
                                 Return True
                             End If
                             SafeLog(ioe, "StopAutoBackupService.InvalidOperationException")

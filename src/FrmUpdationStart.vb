@@ -108,7 +108,7 @@ Partial Public Class FrmUpdationStart
 
 
     ' Fields
-    Private BytesReceivedjk As Long
+    Private TotalBytesToReceivejk As Long
     Private ElapsedMillisecondsjk As Double
     Private _activeDownloadClient As System.Net.WebClient
     Private _cancelInProgress As Boolean = False

@@ -117,13 +117,13 @@ Module ModComman
             Directory.CreateDirectory(Application.StartupPath & "\OPERATION\ERROR\PmsUpdaterLog")
         End If
         Dim st As New StackTrace(err, True)
-        Dim LineNo As String, meno As String
+        Dim LineNo As String, methodNames As String
         LineNo = Right(st.ToString, st.ToString.Length - st.ToString.LastIndexOf(":line") - 5)
-        meno = String.Empty
-        For Each st1 As StackFrame In st.GetFrames()
-            meno &= st1.GetMethod.Name & vbCrLf
+        methodNames = String.Empty
+        For Each frame As StackFrame In st.GetFrames()
+            methodNames &= frame.GetMethod.Name & vbCrLf
         Next
-        My.Computer.FileSystem.WriteAllText(Application.StartupPath & "\OPERATION\ERROR\PmsUpdaterLog\" & frmName & "_Err.txt", "  LN: -" & LineNo & "  -Run Time Ex:(" & err.Message & ") Fun:" & meno & vbCrLf, True)
+        My.Computer.FileSystem.WriteAllText(Application.StartupPath & "\OPERATION\ERROR\PmsUpdaterLog\" & frmName & "_Err.txt", "  LN: -" & LineNo & "  -Run Time Ex:(" & err.Message & ") Fun:" & methodNames & vbCrLf, True)
     End Sub 'JK_LogWritterText
 
     Public Function CompareVersionjk(sV As String, dV As String) As Integer
@@ -250,7 +250,7 @@ Module ModComman
     Sub btnDiscardClick()
         On Error Resume Next
         Dim result As Integer
-        Dim pah As String
+        Dim batchFilePath As String
         Control.CheckForIllegalCrossThreadCalls = False
         Dim fileSystemObj = CreateObject("Scripting.FileSystemObject")
         If (Not fileSystemObj.FolderExists(My.Application.Info.DirectoryPath & "\" & downloadFolderName)) Then
@@ -264,8 +264,8 @@ Module ModComman
             sc.Stop()
         End If
         If fileSystemObj.FileExists(My.Application.Info.DirectoryPath & "\UnInstallService.bat") Then
-            pah = My.Application.Info.DirectoryPath & "\UnInstallService.bat"
-            result = Shell(pah, 0, False) 'running the batch file
+            batchFilePath = My.Application.Info.DirectoryPath & "\UnInstallService.bat"
+            result = Shell(batchFilePath, 0, False) 'running the batch file
         Else
             output = fileSystemObj.CreateTextFile(My.Application.Info.DirectoryPath & "\UnInstallService.bat", True)
             output.WriteLine("set installutil=""C:\Windows\Microsoft.NET\Framework\v4.0.30319\installutil.exe""")
@@ -273,12 +273,12 @@ Module ModComman
             output.WriteLine("%installutil% -u %~dp0\%service%")
             output.WriteLine("pause")
             output.Close()
-            pah = My.Application.Info.DirectoryPath & "\UnInstallService.bat"
-            result = Shell(pah, 0, False) 'running the batch file
+            batchFilePath = My.Application.Info.DirectoryPath & "\UnInstallService.bat"
+            result = Shell(batchFilePath, 0, False) 'running the batch file
         End If
         If fileSystemObj.FileExists(My.Application.Info.DirectoryPath & "\InstallService.bat") Then
-            pah = My.Application.Info.DirectoryPath & "\InstallService.bat"
-            result = Shell(pah, 0, False) 'running the batch file
+            batchFilePath = My.Application.Info.DirectoryPath & "\InstallService.bat"
+            result = Shell(batchFilePath, 0, False) 'running the batch file
             output = fileSystemObj.CreateTextFile(My.Application.Info.DirectoryPath & "\" & downloadFolderName & "\aucheckstate.dat", True)
             output.WriteLine("START")
             output.Close()
@@ -289,8 +289,8 @@ Module ModComman
             output.WriteLine("%installutil% %~dp0\%service%")
             output.WriteLine("pause")
             output.Close()
-            pah = My.Application.Info.DirectoryPath & "\InstallService.bat"
-            result = Shell(pah, 0, False) 'running the batch file
+            batchFilePath = My.Application.Info.DirectoryPath & "\InstallService.bat"
+            result = Shell(batchFilePath, 0, False) 'running the batch file
             output = fileSystemObj.CreateTextFile(My.Application.Info.DirectoryPath & "\" & downloadFolderName & "\aucheckstate.dat", True)
             output.WriteLine("START")
             output.Close()
