@@ -451,11 +451,11 @@ Partial Public Class FrmUpdationStart
                 ' fourth, is logged and the application exits.
                 If ex.Message.Contains("Root element is missing.") AndAlso looptime < 3 Then
                     looptime += 1
-                    File.Delete(My.Application.Info.DirectoryPath + "\" + downloadFolderName + "\" + "updater.xml")
+                    Dim destfilename As String = My.Application.Info.DirectoryPath + "\" + downloadFolderName + "\" + "updater.xml"
+                    File.Delete(destfilename)
                     Dim wdclient As New WebClient()
                     _activeDownloadClient = wdclient
                     Dim SourceURI = New Uri(SourceFile)
-                    Dim destfilename As String = My.Application.Info.DirectoryPath + "\" + downloadFolderName + "\" + "updater.xml"
                     Try
                         wdclient.DownloadFile(SourceURI, destfilename)
                     Catch downloadEx As Exception
